@@ -27,8 +27,8 @@ Public Class Form1
         If sTemplateName <> "" Then
             sFinalXLSX = Path.GetDirectoryName(sFinalXLSX) & "\" & sTemplateName & ".XLSX"
         End If
-        Dim x As New pelrito.clsJFLtoIceXLSX
-        x.ConvertJFLtoSimpleXLS(sFullDumpJFL, sFinalXLSX, sTemplateName)
+        Dim oConverter As New pelrito.clsJFLtoIceXLSX
+        oConverter.ConvertJFLtoSimpleXLS(sFullDumpJFL, sFinalXLSX, sTemplateName)
         Beep()
         lblStatus.Text = "ESB Complete"
         pauseForSecs(2)
@@ -45,17 +45,17 @@ Public Class Form1
         Dim sTemplate As String = Path.ChangeExtension(GetFormFilePath("\templates\" & sTemplateName), ".xlsx")
         If Not File.Exists(sTemplate) Then sTemplate = Path.ChangeExtension(sTemplate, ".xls")
 
-        Dim x As New pelrito.clsJFLtoIceXLSX
+        Dim oConverter As New pelrito.clsJFLtoIceXLSX
         Dim iReturn As Integer = 0
         If File.Exists(sTemplate) Then
             lblStatus.Text = "Converting To Paged Templated XLSX:" & sTemplateName
             pauseForSecs(1)
-            iReturn = x.ConvertJFLtoPagedXLSTemplate(sJFL, sFinalXLSX, sTemplate)
+            iReturn = oConverter.ConvertJFLtoPagedXLSTemplate(sJFL, sFinalXLSX, sTemplate)
         Else
             lblStatus.Text = "Converting To Default XLSX"
             pauseForSecs(1)
             sFinalXLSX = Path.ChangeExtension(sFinalXLSX, ".XLSX")
-            iReturn = x.ConvertJFLtoSimpleXLS(sJFL, sFinalXLSX, "")
+            iReturn = oConverter.ConvertJFLtoSimpleXLS(sJFL, sFinalXLSX, "")
         End If
         Beep()
         lblStatus.Text = "Complete"
@@ -90,10 +90,10 @@ Public Class Form1
 
     Private Function StartSingleFeatureXLSProduction(sJFL As String, sTemplateXLSX As String, sFinalXLS As String) As Boolean
         If Not File.Exists(sTemplateXLSX) Then Return False
-        Dim x As New pelrito.clsJFLtoIceXLSX
+        Dim oConverter As New pelrito.clsJFLtoIceXLSX
         lblStatus.Text = "Converting To Single Feature Templated XLSX:" & sTemplateXLSX
         pauseForSecs(1)
-        If x.ConvertSingleFeatureJFLtoTemplatedXLS(sJFL, sFinalXLS, sTemplateXLSX) = -1 Then
+        If oConverter.ConvertSingleFeatureJFLtoTemplatedXLS(sJFL, sFinalXLS, sTemplateXLSX) = -1 Then
             Return False
         Else
             lblStatus.Text = "Complete OK:" & sFinalXLS
