@@ -154,8 +154,8 @@ Public Class Form1
                 bCopyToParentFolder = True
             End If
             Dim sTemplateMasterFolder As String = GetMyMasterConsoleRootFolder(sSiteName) & "\Forms\Templates"
-            Dim x As List(Of String) = ReadAllLines(sFullURL)
-            For Each sLine As String In x
+            Dim sLines As List(Of String) = ReadAllLines(sFullURL)
+            For Each sLine As String In sLines
                 Dim sClassifier As String = ExtractJSONfield("_CLASS", sLine)
                 Dim sFoid As String = ExtractJSONfield("_FOID", sLine)
                 If Not (sClassifier = "" Or sFoid = "") Then
@@ -165,7 +165,7 @@ Public Class Form1
                         Dim sChildformParentFOIDProp As String = GetConfigSettingMasterConsole(sSiteName, "XLSCHILDFORMPARENTFIELD-" & sClassifier)
                         Dim sFilter As String = GetConfigSettingMasterConsole(sSiteName, "XLSFILTER-" & sClassifier)
                         Dim sCustomNamePropName As String = GetConfigSettingMasterConsole(sSiteName, "XLSFILENAMEFIELD")
-                        Dim sTempSingleAssetJSL As String = MakeSingleAssetJob(sLine, sFoid, sChildformParentFOIDProp, x, sTempFolder)
+                        Dim sTempSingleAssetJSL As String = MakeSingleAssetJob(sLine, sFoid, sChildformParentFOIDProp, sLines, sTempFolder)
                         If sFilter = "" Or (sFilter <> "" And DoesSingleMatchFilter(sTempSingleAssetJSL, sFilter) = True) Then
                             Dim sXLSFilename As String = sFoid
                             If Not sCustomNamePropName = "" Then
