@@ -102,9 +102,9 @@ Public Class Form1
         End If
     End Function
     Private Function MakeSingleAssetJob(sParentLine As String, sFoid As String, sChildformParentFOID As String, sLines As List(Of String), sTempFolder As String) As String
-        Dim sSingleAssetJSL As String = sTempFolder & "\" & sFoid & ".JFL"
+        Dim sSingleAssetJFL As String = sTempFolder & "\" & sFoid & ".JFL"
 
-        Dim oWriteFile As New System.IO.StreamWriter(sSingleAssetJSL)
+        Dim oWriteFile As New System.IO.StreamWriter(sSingleAssetJFL)
 
         'Write Parent Asset First
         oWriteFile.WriteLine(sParentLine)
@@ -118,7 +118,7 @@ Public Class Form1
             Next
         End If
         oWriteFile.Close()
-        Return sSingleAssetJSL
+        Return sSingleAssetJFL
     End Function
 
     Private Sub CopyToParentFolder(sFile As String)
@@ -126,8 +126,8 @@ Public Class Form1
         CopyFile(sFile, sStartFolder)
     End Sub
 
-    Private Function DoesSingleMatchFilter(sTempSingleAssetJSL As String, sFilter As String) As Boolean
-        Dim sall As String = File.ReadAllText(sTempSingleAssetJSL)
+    Private Function DoesSingleMatchFilter(sTempSingleAssetJFL As String, sFilter As String) As Boolean
+        Dim sall As String = File.ReadAllText(sTempSingleAssetJFL)
         If sFilter.StartsWith("-") Then
             sFilter = sFilter.Substring(1)
             If sall.Contains(sFilter) Then
@@ -165,8 +165,8 @@ Public Class Form1
                         Dim sChildformParentFOIDProp As String = GetConfigSettingMasterConsole(sSiteName, "XLSCHILDFORMPARENTFIELD-" & sClassifier)
                         Dim sFilter As String = GetConfigSettingMasterConsole(sSiteName, "XLSFILTER-" & sClassifier)
                         Dim sCustomNamePropName As String = GetConfigSettingMasterConsole(sSiteName, "XLSFILENAMEFIELD")
-                        Dim sTempSingleAssetJSL As String = MakeSingleAssetJob(sLine, sFoid, sChildformParentFOIDProp, sLines, sTempFolder)
-                        If sFilter = "" Or (sFilter <> "" And DoesSingleMatchFilter(sTempSingleAssetJSL, sFilter) = True) Then
+                        Dim sTempSingleAssetJFL As String = MakeSingleAssetJob(sLine, sFoid, sChildformParentFOIDProp, sLines, sTempFolder)
+                        If sFilter = "" Or (sFilter <> "" And DoesSingleMatchFilter(sTempSingleAssetJFL, sFilter) = True) Then
                             Dim sXLSFilename As String = sFoid
                             If Not sCustomNamePropName = "" Then
                                 If Not ExtractJSONfield(sCustomNamePropName, sLine) = "" Then
@@ -175,7 +175,7 @@ Public Class Form1
                             End If
                             Dim sFinalXLS As String = sFinalXLSFolder & "\" & sXLSFilename & ".xlsx"
 
-                            If StartSingleFeatureXLSProduction(sTempSingleAssetJSL, sSingleFeatureTemplateXLS, sFinalXLS) = True Then
+                            If StartSingleFeatureXLSProduction(sTempSingleAssetJFL, sSingleFeatureTemplateXLS, sFinalXLS) = True Then
                                 If bCopyToParentFolder = True Then
                                     CopyToParentFolder(sFinalXLS)
                                 End If
